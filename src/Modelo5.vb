@@ -63,7 +63,7 @@ Public Class Modelo5
                                     & "^PW800" _
                                     & "^LL280" _
                                     & "^LS5" _
-                                    & String.Format("^FT25,265^A0B,19,24^FR^FD", empresaDes) _
+                                    & String.Format("^FT25,265^A0B,19,24^FR^FD {0} ^FS", empresaDes) _
                         & "^FO40,5^GB630,250,4^FS" _
                         & String.Format("^FT50,75^A0N,80,75^FD{0}^FS", codigo) _
                         & String.Format("^FT50,120^A0N,45,50^FDC.O.:{0}^FS", codigoOri) _
