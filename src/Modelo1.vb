@@ -12,8 +12,8 @@ Public Class Modelo1
             ' With no resolver, no external DTD or entity is fetched while loading.
             d.XmlResolver = Nothing
             log.Debug("Carga de los datos a formato XML")
-            ' Every ampersand is dropped before parsing, so 'A&B' prints as 'AB'.
-            d.LoadXml(datos.Replace("&", ""))
+            ' Every ampersand that starts no entity is dropped before parsing, so 'A&B' prints as 'AB'.
+            d.LoadXml(Regex.Replace(datos, "&(?!#?\w+;)", ""))
             ' The root must be etiqueta and every field below must exist; a missing node throws
             ' and the job returns False.
             Dim nEnc As XmlNode = d.DocumentElement.SelectSingleNode("/etiqueta")

@@ -15,8 +15,8 @@ Public Class Modelo3
             Dim d As New XmlDocument()
             d.XmlResolver = Nothing
             log.Debug("Carga de los datos a formato XML")
-            ' Ampersands are removed before parsing, so 'A&B' prints as 'AB'.
-            d.LoadXml(datos.Replace("&", ""))
+            ' Ampersands that start no entity are removed before parsing, so 'A&B' prints as 'AB'.
+            d.LoadXml(Regex.Replace(datos, "&(?!#?\w+;)", ""))
             Dim nEnc As XmlNode = d.DocumentElement.SelectSingleNode("/etiqueta")
 
             log.Debug("Comienzo de lectura de campos del XML")
@@ -65,7 +65,7 @@ Public Class Modelo3
             & "A120,24,0,5,1,1,N,""{1}""" + vbCrLf _
             & "A120,80,0,4,1,2,N,""C.O.:{2} {3}""" + vbCrLf _
             & "A120,136,0,4,1,2,N,""{4}""" + vbCrLf _
-            & "A120,240,0,3,1,1,N,""PROVE {5} DEL {6}""" + vbCrLf _
+            & "A120,240,0,3,1,1,N,""{5} {6}""" + vbCrLf _
             & "B720,256,3,1,1,3,80,N,""{7}""" + vbCrLf _
             & "P{8}" + vbCrLf _
             , empresaDes, codigo, codigoOri, ubicacion, descripcion, provedor, ingreso, codigoBarras, cantidad)

@@ -15,8 +15,8 @@ Public Class Modelo5
             Dim d As New XmlDocument()
             d.XmlResolver = Nothing
             log.Debug("Carga de los datos a formato XML")
-            ' Ampersands are removed before parsing, so 'A&B' prints as 'AB'.
-            d.LoadXml(datos.Replace("&", ""))
+            ' Ampersands that start no entity are removed before parsing, so 'A&B' prints as 'AB'.
+            d.LoadXml(Regex.Replace(datos, "&(?!#?\w+;)", ""))
             Dim nEnc As XmlNode = d.DocumentElement.SelectSingleNode("/etiqueta")
 
             log.Debug("Comienzo de lectura de campos del XML")

@@ -15,12 +15,13 @@ Public Class ModeloPlantilla
             Dim d As New XmlDocument()
             d.XmlResolver = Nothing
             log.Debug("Carga de los datos a formato XML")
-            d.LoadXml(datos.Replace("&", ""))
+            d.LoadXml(Regex.Replace(datos, "&(?!#?\w+;)", ""))
             Dim nEnc As XmlNode = d.DocumentElement.SelectSingleNode("/etiqueta")
 
             Dim cadena As String = plantilla
-            ' Matches come from the unfilled template, so inserted values are never scanned for
-            ' tokens.
+            Dim desplazamiento As Integer = 0
+            ' Matches come from the unfilled template and each is replaced at its own place, so
+            ' inserted values are never scanned for tokens.
             Dim matchDatos = Regex.Matches(cadena, "\$\w+\$", RegexOptions.IgnoreCase)
             For Each m As Match In matchDatos
                 If (m.Success) Then
@@ -32,7 +33,8 @@ Public Class ModeloPlantilla
                     If (nItem IsNot Nothing) Then
                         valor = nItem.InnerText
                     End If
-                    cadena = cadena.ReplaceFirst(m.Value, valor)
+                    cadena = cadena.Remove(m.Index + desplazamiento, m.Length).Insert(m.Index + desplazamiento, valor)
+                    desplazamiento += valor.Length - m.Length
                 End If
             Next
 

@@ -34,7 +34,7 @@ Public Class ModelosTests
         Assert.Equal(vbCrLf & "Q280,24" & vbCrLf & "R000,000" & vbCrLf & "N" & vbCrLf & "S1" & vbCrLf & "D02" & vbCrLf _
             & "X104,8,4,705,265" & vbCrLf & "A48,248,3,3,1,1,R,""ACME""" & vbCrLf & "A120,24,0,5,1,1,N,""A1""" & vbCrLf _
             & "A120,80,0,4,1,2,N,""C.O.:O1 U1""" & vbCrLf & "A120,136,0,4,1,2,N,""TORNILLO HEXAGONAL 10X50 ZINC""" & vbCrLf _
-            & "A120,240,0,3,1,1,N,""PROVE PROVE 9 INGRESO DEL """ & vbCrLf & "B720,256,3,1,1,3,80,N,""123""" & vbCrLf _
+            & "A120,240,0,3,1,1,N,""PROVE 9 INGRESO """ & vbCrLf & "B720,256,3,1,1,3,80,N,""123""" & vbCrLf _
             & "P2" & vbCrLf, Impreso(archivo))
     End Sub
 
@@ -65,10 +65,11 @@ Public Class ModelosTests
     <Fact>
     Public Sub Modelo99_EnviaLineasConCrLf()
         Dim archivo As String = Instalar("Modelo99")
-        Assert.True(New Modelo99().Imprimir(Etiqueta, driver, "Modelo99"))
+        Assert.True(New Modelo99().Imprimir(Etiqueta.Replace("<provedor>9</provedor>", "<provedor></provedor>"), driver, "Modelo99"))
         Dim cadena As String = Impreso(archivo)
         Assert.StartsWith(vbCrLf & "Q280,24" & vbCrLf & "R000,000" & vbCrLf, cadena)
-        Assert.Contains("A120,80,0,4,1,2,N,""C.O.:O1 U1""" & vbCrLf & "A120,136,0,4,1,2,N,""TORNILLO HEXAGONAL 10X50 ZINC""" & vbCrLf, cadena)
+        Assert.Contains("A120,80,0,4,1,2,N,""C.O.:O1 U1""" & vbCrLf & "A120,136,0,4,1,2,N,""TORNILLO HEXAGONAL 10X50 ZINC""" & vbCrLf _
+            & "A120,240,0,3,1,1,N,"" """ & vbCrLf, cadena)
         Assert.EndsWith("B720,256,3,3,1,3,80,N,""123""" & vbCrLf & "P2" & vbCrLf, cadena)
     End Sub
 
